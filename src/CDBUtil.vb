@@ -1,6 +1,3 @@
-Imports System.Configuration
-Imports MySql.Data.MySqlClient
-
 Namespace POSMySQL.POSControl
     ''' <summary>
     ''' Database helper of the page: opens the connection set in Web.config and runs its SQL.
