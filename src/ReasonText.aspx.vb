@@ -11,6 +11,9 @@ Partial Class Reasontext_ReasonText
     Dim objCnn As New MySqlConnection
     Dim objDB As New CDBUtil
     Dim i As Integer 'สำหรับใช้เป็น loop
+    ' Held by BtnAddReason_Click from reading the maximums to the insert, so two adds in this
+    ' application never take the same ReasonID.
+    Shared ReadOnly AddLock As New Object
 #End Region
     ''' <summary>
     ''' Index is a running counter shared by GvReasonGroup_RowDataBound and GvReason_RowDataBound. A
@@ -241,14 +244,18 @@ Partial Class Reasontext_ReasonText
             End If
             Dim Maxid As Integer
             Dim Maxorder As Integer
-            ' IDs are MAX(ReasonID)+1 over the whole table, deleted rows included. For example, a
-            ' max of 41 gives 42, and an empty table gives 1.
-            Maxid = SearchMaxID()
-            ' Ordering is also max+1 within the group, and soft-deleted rows count. New reasons
-            ' therefore go last. For example, orderings 1 and 2 plus a deleted 5 give 6.
-            Maxorder = SearchMaxOrdering(CInt(GvReasonGroup.DataKeys(sender.tabindex).Value.ToString))
+            Dim Inserted As Boolean
+            SyncLock AddLock
+                ' IDs are MAX(ReasonID)+1 over the whole table, deleted rows included. For example, a
+                ' max of 41 gives 42, and an empty table gives 1.
+                Maxid = SearchMaxID()
+                ' Ordering is also max+1 within the group, and soft-deleted rows count. New reasons
+                ' therefore go last. For example, orderings 1 and 2 plus a deleted 5 give 6.
+                Maxorder = SearchMaxOrdering(CInt(GvReasonGroup.DataKeys(sender.tabindex).Value.ToString))
 
-            If InsertReasonText(Maxid, CInt(GvReasonGroup.DataKeys(sender.tabindex).Value.ToString), TxtReason.Text, Maxorder, ResultText) Then
+                Inserted = InsertReasonText(Maxid, CInt(GvReasonGroup.DataKeys(sender.tabindex).Value.ToString), TxtReason.Text, Maxorder, ResultText)
+            End SyncLock
+            If Inserted Then
                 'Insert ข้อมูลเสร็จแล้ว Refresh ข้อมูล
                 Dim dt2 As New DataTable
                 dt2 = SearchReasonByGroupID(CInt(GvReasonGroup.DataKeys(sender.tabindex).Value.ToString))
@@ -381,9 +388,9 @@ Partial Class Reasontext_ReasonText
             BtnAddReason = CType(GvReasonGroup.Rows(countsearchgroupid).FindControl("BtnAddReason"), Button)
 
             LblReason.Text = "แก้ไขเหตุผล"
-            ' BtnEditReason_Click updates whatever ReasonID is held here. The key is per session,
-            ' not per group row, so the reason picked last for editing is the one saved.
-            Session("ReasonID") = dt.Rows(0)("ReasonID")
+            ' BtnEditReason_Click updates the ReasonID held here. It is kept in this page's view
+            ' state under the group row, so each open form saves the reason it was given.
+            ViewState("ReasonID" & countsearchgroupid) = dt.Rows(0)("ReasonID")
             TxtReason.Text = dt.Rows(0)("ReasonText")
             BtnEditReason.Visible = True
             BtnCancel.Visible = True
@@ -411,8 +418,8 @@ Partial Class Reasontext_ReasonText
         BtnCancel = CType(GvReasonGroup.Rows(sender.TabIndex).FindControl("BtnCancel"), Button)
         BtnAddReason = CType(GvReasonGroup.Rows(sender.TabIndex).FindControl("BtnAddReason"), Button)
         Dim ResultText As String = ""
-        ' With no ReasonID in the session, CInt gives 0.
-        Dim ReasonID As Integer = CInt(Session("ReasonID"))
+        ' With no ReasonID held for this group row, CInt gives 0.
+        Dim ReasonID As Integer = CInt(ViewState("ReasonID" & sender.TabIndex))
         If TxtReason.Text = "" Then
             ScriptManager.RegisterStartupScript(Page, GetType(String), "Test", "<script>alert('กรุณากรอก ข้อความ');</script>", False)
         Else

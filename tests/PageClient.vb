@@ -25,14 +25,14 @@ Public Class PageClient
         Return Regex.Matches(Html, "\$ImgDown""[^>]*>\s*(.*?)\s*<a ", RegexOptions.Singleline).Select(Function(m) m.Groups(1).Value).ToList()
     End Function
 
-    ''' <summary>Posts the form back with its hidden and text fields and a click on the named control.</summary>
+    ''' <summary>Posts the form back with its hidden and text fields and a click on the named control, the text going into the box of that control's group.</summary>
     Public Sub Click(ByVal name As String, Optional ByVal text As String = Nothing)
         Dim fields As New Dictionary(Of String, String)
         For Each tag As Match In Regex.Matches(Html, "<input [^>]*type=""(?:hidden|text)""[^>]*>")
             Dim value = Regex.Match(tag.Value, "value=""([^""]*)""").Groups(1).Value
             fields(Regex.Match(tag.Value, "name=""([^""]*)""").Groups(1).Value) = WebUtility.HtmlDecode(value)
         Next
-        If text IsNot Nothing Then fields(Names("TxtReason").Single()) = text
+        If text IsNot Nothing Then fields(name.Substring(0, name.LastIndexOf("$"c)) & "$TxtReason") = text
         If Html.Contains("__doPostBack(&#39;" & name & "&#39;") Then
             fields("__EVENTTARGET") = name
         ElseIf Html.Contains("type=""image"" name=""" & name & """") Then

@@ -82,6 +82,19 @@ Public Class ReasonTextPageTests
     End Sub
 
     <Fact>
+    Public Sub SaveStoresTheReasonEditedInItsOwnGroup()
+        PageClient.Reset("INSERT INTO ReasonTextGroup VALUES (1,'Void',1),(2,'Other',1)",
+                         "INSERT INTO ReasonText VALUES (1,1,'reason one',1,0),(2,2,'reason two',1,0)")
+        Dim page As New PageClient
+        page.Click(page.Names("ImgSearch")(0))
+        page.Click(page.Names("ImgSearch")(1))
+        page.Click(page.Names("LbntEdit")(0))
+        page.Click(page.Names("LbntEdit")(1))
+        page.Click(page.Names("BtnEditReason")(0), "reason 1 changed")
+        Assert.Equal("1,reason 1 changed;2,reason two", PageClient.Query("SELECT ReasonID,ReasonText FROM ReasonText"))
+    End Sub
+
+    <Fact>
     Public Sub CancelEmptiesBoxAndReturnsToAddMode()
         Dim page = ThreeReasons()
         page.Click(page.Names("LbntEdit")(0))
