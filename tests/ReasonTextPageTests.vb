@@ -83,10 +83,7 @@ Public Class ReasonTextPageTests
 
     <Fact>
     Public Sub SaveStoresTheReasonEditedInItsOwnGroup()
-        PageClient.Reset("INSERT INTO ReasonTextGroup VALUES (1,'Void',1),(2,'Other',1)",
-                         "INSERT INTO ReasonText VALUES (1,1,'reason one',1,0),(2,2,'reason two',1,0)")
-        Dim page As New PageClient
-        page.Click(page.Names("ImgSearch")(0))
+        Dim page = OpenGroup("(1,1,'reason one',1,0)", "(2,2,'reason two',1,0)")
         page.Click(page.Names("ImgSearch")(1))
         page.Click(page.Names("LbntEdit")(0))
         page.Click(page.Names("LbntEdit")(1))
