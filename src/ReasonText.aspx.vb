@@ -64,8 +64,8 @@ Partial Class Reasontext_ReasonText
         GvReasonGroup.DataBind()
 
     End Sub
-    Sub SearchText(ByVal ReasoonGroupName As String)
-        strText = ReasoonGroupName
+    Sub SearchText(ByVal ReasonGroupName As String)
+        strText = ReasonGroupName
     End Sub
 
     ''' <summary>
