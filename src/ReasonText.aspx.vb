@@ -314,19 +314,19 @@ Partial Class Reasontext_ReasonText
             If DeleteReasonText(ReasonID, ResultText) Then
 
                 Dim ImgSearch As ImageButton
-                Dim countsearchgroupid As Integer = 0
+                Dim GroupRowIndex As Integer = 0
                 ' Finds the group row whose DataKey matches the reason's group. If none matches,
                 ' row 0 is used.
                 For j As Integer = 0 To GvReasonGroup.Rows.Count - 1
                     If GvReasonGroup.DataKeys(j).Value.ToString = dt.Rows(0)("ReasonGroupID") Then
-                        countsearchgroupid = j
+                        GroupRowIndex = j
                         Exit For
                     End If
                 Next
-                ImgSearch = CType(GvReasonGroup.Rows(countsearchgroupid).FindControl("ImgSearch"), ImageButton)
+                ImgSearch = CType(GvReasonGroup.Rows(GroupRowIndex).FindControl("ImgSearch"), ImageButton)
 
                 Dim GvReason As GridView
-                GvReason = CType(GvReasonGroup.Rows(countsearchgroupid).FindControl("GvReason"), GridView)
+                GvReason = CType(GvReasonGroup.Rows(GroupRowIndex).FindControl("GvReason"), GridView)
                 Dim dt2 As New DataTable
                 dt2 = SearchReasonByGroupID(CInt(dt.Rows(0)("ReasonGroupID")))
                 If dt2.Rows.Count > 0 Then
@@ -370,27 +370,27 @@ Partial Class Reasontext_ReasonText
 
             Dim ImgSearch As ImageButton
             Dim GvReason As GridView
-            Dim countsearchgroupid As Integer = 0
+            Dim GroupRowIndex As Integer = 0
             For j As Integer = 0 To GvReasonGroup.Rows.Count - 1
                 If GvReasonGroup.DataKeys(j).Value.ToString = dt.Rows(0)("ReasonGroupID") Then
-                    countsearchgroupid = j
+                    GroupRowIndex = j
                     Exit For
                 End If
             Next
-            ImgSearch = CType(GvReasonGroup.Rows(countsearchgroupid).FindControl("ImgSearch"), ImageButton)
-            GvReason = CType(GvReasonGroup.Rows(countsearchgroupid).FindControl("GvReason"), GridView)
+            ImgSearch = CType(GvReasonGroup.Rows(GroupRowIndex).FindControl("ImgSearch"), ImageButton)
+            GvReason = CType(GvReasonGroup.Rows(GroupRowIndex).FindControl("GvReason"), GridView)
             Dim TxtReason As TextBox
             Dim LblReason As Label
-            TxtReason = CType(GvReasonGroup.Rows(countsearchgroupid).FindControl("TxtReason"), TextBox)
-            LblReason = CType(GvReasonGroup.Rows(countsearchgroupid).FindControl("LblReason"), Label)
-            BtnEditReason = CType(GvReasonGroup.Rows(countsearchgroupid).FindControl("BtnEditReason"), Button)
-            BtnCancel = CType(GvReasonGroup.Rows(countsearchgroupid).FindControl("BtnCancel"), Button)
-            BtnAddReason = CType(GvReasonGroup.Rows(countsearchgroupid).FindControl("BtnAddReason"), Button)
+            TxtReason = CType(GvReasonGroup.Rows(GroupRowIndex).FindControl("TxtReason"), TextBox)
+            LblReason = CType(GvReasonGroup.Rows(GroupRowIndex).FindControl("LblReason"), Label)
+            BtnEditReason = CType(GvReasonGroup.Rows(GroupRowIndex).FindControl("BtnEditReason"), Button)
+            BtnCancel = CType(GvReasonGroup.Rows(GroupRowIndex).FindControl("BtnCancel"), Button)
+            BtnAddReason = CType(GvReasonGroup.Rows(GroupRowIndex).FindControl("BtnAddReason"), Button)
 
             LblReason.Text = "แก้ไขเหตุผล"
             ' BtnEditReason_Click updates the ReasonID held here. It is kept in this page's view
             ' state under the group row, so each open form saves the reason it was given.
-            ViewState("ReasonID" & countsearchgroupid) = dt.Rows(0)("ReasonID")
+            ViewState("ReasonID" & GroupRowIndex) = dt.Rows(0)("ReasonID")
             TxtReason.Text = dt.Rows(0)("ReasonText")
             BtnEditReason.Visible = True
             BtnCancel.Visible = True
@@ -470,15 +470,15 @@ Partial Class Reasontext_ReasonText
             dt1 = SearchReasonTextByReasonID(ReasonId)
             Dim OrderingFirst As Integer
             OrderingFirst = CInt(dt1.Rows(0)("Ordering"))
-            Dim countsearchgroupid As Integer = 0
+            Dim GroupRowIndex As Integer = 0
             For j As Integer = 0 To GvReasonGroup.Rows.Count - 1
                 If GvReasonGroup.DataKeys(j).Value.ToString = dt1.Rows(0)("ReasonGroupID") Then
-                    countsearchgroupid = j
+                    GroupRowIndex = j
                     Exit For
                 End If
             Next
             Dim GvReason As GridView
-            GvReason = CType(GvReasonGroup.Rows(countsearchgroupid).FindControl("GvReason"), GridView)
+            GvReason = CType(GvReasonGroup.Rows(GroupRowIndex).FindControl("GvReason"), GridView)
             Dim indexreasonid As Integer = 0
             ' The neighbour comes from the grid's DataKeys, which reflect the order last bound,
             ' not a fresh query. This loop uses the class-level i.
@@ -488,12 +488,12 @@ Partial Class Reasontext_ReasonText
                     Exit For
                 End If
             Next
-            Dim beforeindex As Integer
+            Dim ReasonIdBefore As Integer
             ' On the top row indexreasonid - 1 is -1. DataKeys then throws, and the Catch shows
             ' the message in LblErr.
-            beforeindex = GvReason.DataKeys(indexreasonid - 1).Value.ToString
+            ReasonIdBefore = GvReason.DataKeys(indexreasonid - 1).Value.ToString
             Dim dt2 As DataTable
-            dt2 = SearchReasonTextByReasonID(beforeindex)
+            dt2 = SearchReasonTextByReasonID(ReasonIdBefore)
             Dim OrderingBefore As Integer
             OrderingBefore = CInt(dt2.Rows(0)("Ordering"))
             Dim ResultText As String = ""
@@ -503,7 +503,7 @@ Partial Class Reasontext_ReasonText
                 LblErr.Text = ResultText
                 Exit Sub
             End If
-            If Not UpdateOrdering(beforeindex, OrderingFirst, ResultText) Then
+            If Not UpdateOrdering(ReasonIdBefore, OrderingFirst, ResultText) Then
                 LblErr.Text = ResultText
                 Exit Sub
             End If
@@ -529,15 +529,15 @@ Partial Class Reasontext_ReasonText
             dt1 = SearchReasonTextByReasonID(ReasonId)
             Dim OrderingFirst As Integer
             OrderingFirst = CInt(dt1.Rows(0)("Ordering"))
-            Dim countsearchgroupid As Integer = 0
+            Dim GroupRowIndex As Integer = 0
             For j As Integer = 0 To GvReasonGroup.Rows.Count - 1
                 If GvReasonGroup.DataKeys(j).Value.ToString = dt1.Rows(0)("ReasonGroupID") Then
-                    countsearchgroupid = j
+                    GroupRowIndex = j
                     Exit For
                 End If
             Next
             Dim GvReason As GridView
-            GvReason = CType(GvReasonGroup.Rows(countsearchgroupid).FindControl("GvReason"), GridView)
+            GvReason = CType(GvReasonGroup.Rows(GroupRowIndex).FindControl("GvReason"), GridView)
             Dim indexreasonid As Integer = 0
             For i = 0 To GvReason.Rows.Count - 1
                 If GvReason.DataKeys(i).Value.ToString = dt1.Rows(0)("ReasonID") Then
@@ -545,12 +545,12 @@ Partial Class Reasontext_ReasonText
                     Exit For
                 End If
             Next
-            Dim afterindex As Integer
+            Dim ReasonIdAfter As Integer
             ' On the bottom row indexreasonid + 1 is past the end. DataKeys throws and the Catch
             ' reports it.
-            afterindex = GvReason.DataKeys(indexreasonid + 1).Value.ToString
+            ReasonIdAfter = GvReason.DataKeys(indexreasonid + 1).Value.ToString
             Dim dt2 As DataTable
-            dt2 = SearchReasonTextByReasonID(afterindex)
+            dt2 = SearchReasonTextByReasonID(ReasonIdAfter)
             Dim OrderingAfter As Integer
             OrderingAfter = CInt(dt2.Rows(0)("Ordering"))
             Dim ResultText As String = ""
@@ -560,7 +560,7 @@ Partial Class Reasontext_ReasonText
                 LblErr.Text = ResultText
                 Exit Sub
             End If
-            If Not UpdateOrdering(afterindex, OrderingFirst, ResultText) Then
+            If Not UpdateOrdering(ReasonIdAfter, OrderingFirst, ResultText) Then
                 LblErr.Text = ResultText
                 Exit Sub
             End If
