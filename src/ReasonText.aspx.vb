@@ -313,7 +313,6 @@ Partial Class Reasontext_ReasonText
             dt = SearchReasonTextByReasonID(ReasonID)
             If DeleteReasonText(ReasonID, ResultText) Then
 
-                Dim ImgSearch As ImageButton
                 Dim GroupRowIndex As Integer = 0
                 ' Finds the group row whose DataKey matches the reason's group. If none matches,
                 ' row 0 is used.
@@ -323,7 +322,6 @@ Partial Class Reasontext_ReasonText
                         Exit For
                     End If
                 Next
-                ImgSearch = CType(GvReasonGroup.Rows(GroupRowIndex).FindControl("ImgSearch"), ImageButton)
 
                 Dim GvReason As GridView
                 GvReason = CType(GvReasonGroup.Rows(GroupRowIndex).FindControl("GvReason"), GridView)
@@ -364,12 +362,9 @@ Partial Class Reasontext_ReasonText
             Dim BtnCancel As Button
             Dim BtnEditReason As Button
             Dim ReasonId As Integer = CInt(sender.tabindex)
-            Dim ResultText As String = ""
             Dim dt As New DataTable
             dt = SearchReasonTextByReasonID(ReasonId)
 
-            Dim ImgSearch As ImageButton
-            Dim GvReason As GridView
             Dim GroupRowIndex As Integer = 0
             For j As Integer = 0 To GvReasonGroup.Rows.Count - 1
                 If GvReasonGroup.DataKeys(j).Value.ToString = dt.Rows(0)("ReasonGroupID") Then
@@ -377,8 +372,6 @@ Partial Class Reasontext_ReasonText
                     Exit For
                 End If
             Next
-            ImgSearch = CType(GvReasonGroup.Rows(GroupRowIndex).FindControl("ImgSearch"), ImageButton)
-            GvReason = CType(GvReasonGroup.Rows(GroupRowIndex).FindControl("GvReason"), GridView)
             Dim TxtReason As TextBox
             Dim LblReason As Label
             TxtReason = CType(GvReasonGroup.Rows(GroupRowIndex).FindControl("TxtReason"), TextBox)
@@ -403,7 +396,6 @@ Partial Class Reasontext_ReasonText
     Protected Sub BtnEditReason_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim TxtReason As TextBox
         Dim GvReason As GridView
-        Dim ImgSearch As ImageButton
         Dim LblReason As Label
         Dim BtnEditReason As Button
         Dim BtnCancel As Button
@@ -412,7 +404,6 @@ Partial Class Reasontext_ReasonText
         ' a ReasonID.
         TxtReason = CType(GvReasonGroup.Rows(sender.TabIndex).FindControl("TxtReason"), TextBox)
         GvReason = CType(GvReasonGroup.Rows(sender.TabIndex).FindControl("GvReason"), GridView)
-        ImgSearch = CType(GvReasonGroup.Rows(sender.TabIndex).FindControl("ImgSearch"), ImageButton)
         LblReason = CType(GvReasonGroup.Rows(sender.TabIndex).FindControl("LblReason"), Label)
         BtnEditReason = CType(GvReasonGroup.Rows(sender.TabIndex).FindControl("BtnEditReason"), Button)
         BtnCancel = CType(GvReasonGroup.Rows(sender.TabIndex).FindControl("BtnCancel"), Button)
