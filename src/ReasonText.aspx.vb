@@ -147,16 +147,16 @@ Partial Class Reasontext_ReasonText
             ' The group row index goes into TabIndex and CommandArgument. The group-level click
             ' handlers read sender.TabIndex to find this row in GvReasonGroup.Rows and DataKeys.
             ImgSearch.CommandArgument = Index.ToString
-            ImgSearch.TabIndex = Index.ToString
+            ImgSearch.TabIndex = Index
 
             BtnAddReason.CommandArgument = Index.ToString
-            BtnAddReason.TabIndex = Index.ToString
+            BtnAddReason.TabIndex = Index
 
             BtnEditReason.CommandArgument = Index.ToString
-            BtnEditReason.TabIndex = Index.ToString
+            BtnEditReason.TabIndex = Index
 
             BtnCancel.CommandArgument = Index.ToString
-            BtnCancel.TabIndex = Index.ToString
+            BtnCancel.TabIndex = Index
             Index += 1
         End If
     End Sub
@@ -192,8 +192,8 @@ Partial Class Reasontext_ReasonText
             ' its view-state rows and is simply shown again.
             If GvReason.Rows.Count = 0 Then
 
-                Dim dt1 As New DataTable
-                dt1 = SearchReasonByGroupID((CInt(GvReasonGroup.DataKeys(sender.tabindex).Value.ToString)))
+                Dim dt1 As DataTable
+                dt1 = SearchReasonByGroupID(CInt(GvReasonGroup.DataKeys(sender.tabindex).Value))
                 If dt1.Rows.Count > 0 Then
                     ' Session must hold the table before DataBind, because GvReason_RowDataBound
                     ' reads each ReasonID from it by row position.
@@ -251,14 +251,14 @@ Partial Class Reasontext_ReasonText
                 Maxid = SearchMaxID()
                 ' Ordering is also max+1 within the group, and soft-deleted rows count. New reasons
                 ' therefore go last. For example, orderings 1 and 2 plus a deleted 5 give 6.
-                Maxorder = SearchMaxOrdering(CInt(GvReasonGroup.DataKeys(sender.tabindex).Value.ToString))
+                Maxorder = SearchMaxOrdering(CInt(GvReasonGroup.DataKeys(sender.tabindex).Value))
 
-                Inserted = InsertReasonText(Maxid, CInt(GvReasonGroup.DataKeys(sender.tabindex).Value.ToString), TxtReason.Text, Maxorder, ResultText)
+                Inserted = InsertReasonText(Maxid, CInt(GvReasonGroup.DataKeys(sender.tabindex).Value), TxtReason.Text, Maxorder, ResultText)
             End SyncLock
             If Inserted Then
                 'Insert ข้อมูลเสร็จแล้ว Refresh ข้อมูล
-                Dim dt2 As New DataTable
-                dt2 = SearchReasonByGroupID(CInt(GvReasonGroup.DataKeys(sender.tabindex).Value.ToString))
+                Dim dt2 As DataTable
+                dt2 = SearchReasonByGroupID(CInt(GvReasonGroup.DataKeys(sender.tabindex).Value))
                 Session("Dt_Reason") = dt2
                 GvReason.DataSource = dt2
                 AddHandler GvReason.RowDataBound, AddressOf GvReason_RowDataBound
@@ -307,7 +307,7 @@ Partial Class Reasontext_ReasonText
             ' sender.tabindex holds the ReasonID set in GvReason_RowDataBound.
             Dim ReasonID As Integer = CInt(sender.tabindex)
             Dim ResultText As String = ""
-            Dim dt As New DataTable
+            Dim dt As DataTable
             ' The reason is read before the delete to get its group ID. The row stays in the table
             ' either way, because deleting only sets Deleted=1.
             dt = SearchReasonTextByReasonID(ReasonID)
@@ -325,7 +325,7 @@ Partial Class Reasontext_ReasonText
 
                 Dim GvReason As GridView
                 GvReason = CType(GvReasonGroup.Rows(GroupRowIndex).FindControl("GvReason"), GridView)
-                Dim dt2 As New DataTable
+                Dim dt2 As DataTable
                 dt2 = SearchReasonByGroupID(CInt(dt.Rows(0)("ReasonGroupID")))
                 If dt2.Rows.Count > 0 Then
                     Session("Dt_Reason") = dt2
@@ -362,7 +362,7 @@ Partial Class Reasontext_ReasonText
             Dim BtnCancel As Button
             Dim BtnEditReason As Button
             Dim ReasonId As Integer = CInt(sender.tabindex)
-            Dim dt As New DataTable
+            Dim dt As DataTable
             dt = SearchReasonTextByReasonID(ReasonId)
 
             Dim GroupRowIndex As Integer = 0
@@ -415,9 +415,9 @@ Partial Class Reasontext_ReasonText
             ScriptManager.RegisterStartupScript(Page, GetType(String), "Test", "<script>alert('กรุณากรอก ข้อความ');</script>", False)
         Else
             If UpdateReasonText(ReasonID, TxtReason.Text, ResultText) Then
-                Dim dt As New DataTable
+                Dim dt As DataTable
                 'จะ Update ก็ให้ Refresh ข้อมูลข้างใน
-                dt = SearchReasonByGroupID(CInt(GvReasonGroup.DataKeys(sender.TabIndex).Value.ToString))
+                dt = SearchReasonByGroupID(CInt(GvReasonGroup.DataKeys(sender.TabIndex).Value))
                 Session("Dt_Reason") = dt
                 GvReason.DataSource = dt
                 AddHandler GvReason.RowDataBound, AddressOf GvReason_RowDataBound
@@ -457,7 +457,7 @@ Partial Class Reasontext_ReasonText
             ' Ordering-1, so gaps left by deleted rows do not matter. Example: a reason at 5 below
             ' one at 3 ends at 3, and the other moves to 5.
             Dim ReasonId As Integer = CInt(sender.tabindex)
-            Dim dt1 As New DataTable
+            Dim dt1 As DataTable
             dt1 = SearchReasonTextByReasonID(ReasonId)
             Dim OrderingFirst As Integer
             OrderingFirst = CInt(dt1.Rows(0)("Ordering"))
@@ -482,7 +482,7 @@ Partial Class Reasontext_ReasonText
             Dim ReasonIdBefore As Integer
             ' On the top row indexreasonid - 1 is -1. DataKeys then throws, and the Catch shows
             ' the message in LblErr.
-            ReasonIdBefore = GvReason.DataKeys(indexreasonid - 1).Value.ToString
+            ReasonIdBefore = GvReason.DataKeys(indexreasonid - 1).Value
             Dim dt2 As DataTable
             dt2 = SearchReasonTextByReasonID(ReasonIdBefore)
             Dim OrderingBefore As Integer
@@ -516,7 +516,7 @@ Partial Class Reasontext_ReasonText
     Protected Sub ImgDown_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs)
         Try
             Dim ReasonId As Integer = CInt(sender.tabindex)
-            Dim dt1 As New DataTable
+            Dim dt1 As DataTable
             dt1 = SearchReasonTextByReasonID(ReasonId)
             Dim OrderingFirst As Integer
             OrderingFirst = CInt(dt1.Rows(0)("Ordering"))
@@ -539,7 +539,7 @@ Partial Class Reasontext_ReasonText
             Dim ReasonIdAfter As Integer
             ' On the bottom row indexreasonid + 1 is past the end. DataKeys throws and the Catch
             ' reports it.
-            ReasonIdAfter = GvReason.DataKeys(indexreasonid + 1).Value.ToString
+            ReasonIdAfter = GvReason.DataKeys(indexreasonid + 1).Value
             Dim dt2 As DataTable
             dt2 = SearchReasonTextByReasonID(ReasonIdAfter)
             Dim OrderingAfter As Integer
@@ -641,7 +641,7 @@ Partial Class Reasontext_ReasonText
         Dim strSQL As String = "Insert Into ReasonText(ReasonID,ReasonGroupID,ReasonText,Ordering)"
         ' The text goes through MySqlHelper.EscapeString, and the numbers are integers formatted
         ' into the SQL. A failure returns False with the message instead of throwing.
-        strSQL &= "Values(" & ReasonID.ToString & "," & ReasonGroupID.ToString & ",'" & MySqlHelper.EscapeString(ReasonText.ToString) & "'," & Ordering.ToString & ")"
+        strSQL &= "Values(" & ReasonID.ToString & "," & ReasonGroupID.ToString & ",'" & MySqlHelper.EscapeString(ReasonText) & "'," & Ordering.ToString & ")"
         Try
             objDB.sqlExecute(strSQL, objCnn)
             ResultText = ""
@@ -653,7 +653,7 @@ Partial Class Reasontext_ReasonText
 
     End Function
     Function UpdateReasonText(ByVal ReasonID As Integer, ByVal ReasonText As String, ByRef ResultText As String) As Boolean
-        Dim strSQL As String = "Update ReasonText Set ReasonText='" & MySqlHelper.EscapeString(ReasonText.ToString) & "' Where ReasonID=" & ReasonID.ToString
+        Dim strSQL As String = "Update ReasonText Set ReasonText='" & MySqlHelper.EscapeString(ReasonText) & "' Where ReasonID=" & ReasonID.ToString
         Try
             objDB.sqlExecute(strSQL, objCnn)
             ResultText = ""
